@@ -1,4 +1,6 @@
 Imports System.ComponentModel
+Imports System.ComponentModel.Design
+Imports System.Drawing.Design
 Imports System.IO
 Imports System.Net.NetworkInformation
 Imports System.Reflection
@@ -60,7 +62,7 @@ Public Class clsSetting
     <Description("ネットワーク探索の並列数")>
     Public Property MaxDegreeOfParallelism As Integer = 254
 
-    <Description("マクロを実行するショートカットキー")>
+    <Description("マクロを実行するショートカットキー"), Editor(GetType(CollectionEditor), GetType(UITypeEditor))>
     Public Property ShortcutKeys As New List(Of ShortcutKey)
 End Class
 

@@ -35,8 +35,7 @@ Partial Class frmSetting
         '
         'frmSetting
         '
-        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(384, 361)
         Me.Controls.Add(Me.PG1)
         Me.MaximizeBox = False
