@@ -74,6 +74,8 @@ Public Class Form1Tests
     Public Sub SettingsAreSavedAndTurnedIntoShortcutKeys()
         Dim js As String = Path.Combine(AppDir, "ShortcutKeys.js")
         File.Delete(js)
+        File.Delete(Path.Combine(AppDir, "Setting.xml"))
+        Setting = New clsSetting()
         Dim f As New Form1()
         f.Show()
         WhenShown(Of frmSetting)(Sub(d)

@@ -34,7 +34,7 @@ Namespace Microsoft.Web.WebView2.WinForms
         Public Function EnsureCoreWebView2Async(Optional environment As Object = Nothing) As Task
             _CoreWebView2 = New CoreWebView2(Me)
             RaiseEvent CoreWebView2InitializationCompleted(Me, New CoreWebView2InitializationCompletedEventArgs())
-            Return Task.FromResult(0)
+            Return Task.CompletedTask
         End Function
 
         Friend Sub Navigate(uri As String)
