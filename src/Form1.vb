@@ -99,6 +99,8 @@ Public Class Form1
         Catch ex As Exception
         Finally
             ' COM リソース解放
+            If dev IsNot Nothing AndAlso Marshal.IsComObject(dev) Then Marshal.ReleaseComObject(dev)
+            If sdk IsNot Nothing AndAlso Marshal.IsComObject(sdk) Then Marshal.ReleaseComObject(sdk)
             dev = Nothing
             sdk = Nothing
         End Try
@@ -199,7 +201,7 @@ Public Class Form1
             ' a(0) is the address and a(1) the product name, in the order P_SaveScanResult wrote
             ' them.
             Dim a() As String = Split(sbs(i), ",")
-            If CanPingQuick(a(0), Setting.MaxDegreeOfParallelism) Then
+            If CanPingQuick(a(0), 300) Then
                 Dim aLvitm As New ListViewItem(a(0))
                 aLvitm.SubItems.Add(a(1))
                 LV1.Items.Add(aLvitm)

@@ -101,10 +101,12 @@ Public Class Form2
             Dim mi As MethodInfo = discovery.GetType().GetMethod("ConnectTo")
             If mi IsNot Nothing Then
                 ' The second and third parameters are written back into this array by Invoke,
-                ' which is why the switcher is read from args(1) afterwards.
+                ' which is why the switcher and the failure are read from args(1) and args(2)
+                ' afterwards.
                 Dim args As Object() = New Object() {_atemIpAddress, Nothing, discoveryError}
                 mi.Invoke(discovery, args)
                 _switcher = CType(args(1), IBMDSwitcher)
+                discoveryError = args(2)
             End If
 
             If _switcher IsNot Nothing Then
@@ -297,9 +299,8 @@ Public Class Form2
                 ' The slot count comes back through the ByRef argument.
                 pool.GetMaxCount(maxCount)
 
-                ' With a count of zero, maxCount - 1 overflows and the empty Catch ends the
-                ' listing; slots at 100 or above would overrun MacroInfo and also land in that
-                ' Catch.
+                ' With a count of zero, maxCount - 1 overflows, and slots at 100 or above would
+                ' overrun MacroInfo; either ends the listing in the Catch, which reports it.
                 For idx As UInteger = 0 To CUInt(maxCount - 1)
                     Dim isValid As Integer = 0
                     pool.IsValid(idx, isValid)
@@ -318,6 +319,7 @@ Public Class Form2
 
             End If
         Catch exCOM As Exception
+            MessageBox.Show($"マクロ一覧の取得中にエラーが発生しました{vbCrLf}ATEM Miniの接続を確認してください{vbCrLf}{exCOM.Message}", "マクロ取得エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
