@@ -29,7 +29,6 @@ Public Class Form1
         ElseIf uIPs.Count > 0 Then
             uIP = uIPs(0)
         End If
-        Dim sid As String = String.Join("/", uIPs)
 
         '中断した探索結果ファイルがない場合
         If Not File.Exists(ScanResultFile) Then dJournal.Enabled = False
@@ -137,14 +136,13 @@ Public Class Form1
     ''' </summary>
     Private Sub P_SaveScanResult()
         Dim sbs() As String
-        Dim fn As String = Path.Combine(AppPath, "ScanResult.txt")
 
         ReDim sbs(LV1.Items.Count - 1)
         For i As Integer = 0 To LV1.Items.Count - 1
             sbs(i) = LV1.Items(i).Text & "," & LV1.Items(i).SubItems(1).Text
         Next
 
-        My.Computer.FileSystem.WriteAllText(fn, Join(sbs, vbCrLf), False)
+        My.Computer.FileSystem.WriteAllText(ScanResultFile, Join(sbs, vbCrLf), False)
 
     End Sub
 
