@@ -128,10 +128,10 @@ Public Class Form2
         Try
             ' Types are searched in the interop assembly that defines IBMDSwitcherDiscovery.
             Dim asm As Assembly = GetType(BMDSwitcherAPI.IBMDSwitcherDiscovery).Assembly
-            Dim allDtypes As Type() = asm.GetTypes()
+            Dim allTypes As Type() = asm.GetTypes()
 
             ' Discoveryっぽいクラスをリスト化
-            Dim candidates As List(Of Type) = allDtypes _
+            Dim candidates As List(Of Type) = allTypes _
                 .Where(Function(t) t.IsClass AndAlso t.Name.Contains("Discovery") AndAlso t.Name.EndsWith("Class")) _
                 .ToList()
 
@@ -318,8 +318,8 @@ Public Class Form2
             Else
 
             End If
-        Catch exCOM As Exception
-            MessageBox.Show($"マクロ一覧の取得中にエラーが発生しました{vbCrLf}ATEM Miniの接続を確認してください{vbCrLf}{exCOM.Message}", "マクロ取得エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Catch ex As Exception
+            MessageBox.Show($"マクロ一覧の取得中にエラーが発生しました{vbCrLf}ATEM Miniの接続を確認してください{vbCrLf}{ex.Message}", "マクロ取得エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
